@@ -162,3 +162,11 @@ End Class
     End Sub
 End Class
 #End Region
+''' <summary>
+''' The key type of a comparison, as ProgramProperty.KeyTypeID stores it: 2 for shops
+''' (ProductLevel), 3 for computers (ComputerName).
+''' </summary>
+Public Enum CompareConfigBy
+    CompareByShop = 2
+    CompareByComputer = 3
+End Enum
