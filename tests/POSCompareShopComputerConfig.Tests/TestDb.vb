@@ -49,13 +49,22 @@ Module TestDb
                String.Join(", ", names.Select(Function(n, i) "@p" & i)) & ")", values.ToArray())
     End Sub
 
-    ''' <summary>Runs the SQL with the values as @p0, @p1, ... and gives the first column of the first row.</summary>
-    Function Scalar(ByVal conn As MySqlConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+    ''' <summary>
+    ''' "PropertyID/PropertyValue/PropertyTextValue/PropertyDateValue" of each value row of one key and
+    ''' program type, by PropertyID and joined with ";" (a NULL text or date is left out).
+    ''' </summary>
+    Function PropertyValues(ByVal conn As MySqlConnection, ByVal programTypeID As Integer, ByVal keyID As Integer) As String
+        Return Scalar(conn, "SELECT GROUP_CONCAT(CONCAT_WS('/', PropertyID, PropertyValue, PropertyTextValue, PropertyDateValue) " &
+                "ORDER BY PropertyID SEPARATOR ';') FROM ProgramPropertyValue WHERE ProgramTypeID = @p0 AND KeyID = @p1", programTypeID, keyID)
+    End Function
+
+    ''' <summary>Runs the SQL with the values as @p0, @p1, ... and gives the first column of the first row as text.</summary>
+    Function Scalar(ByVal conn As MySqlConnection, ByVal sql As String, ByVal ParamArray values() As Object) As String
         Using cmd As New MySqlCommand(sql, conn)
             For i = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
             Next
-            Return cmd.ExecuteScalar()
+            Return Convert.ToString(cmd.ExecuteScalar())
         End Using
     End Function
 End Module
