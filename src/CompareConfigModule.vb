@@ -165,9 +165,9 @@ Module CompareConfigModule
                 strKeyName = rows(0).Item(compareFieldKeyName)
             End If
             Select Case fieldDataType
-                Case DataField_Data.FieldType.DataType_Integer
-                    ' An integer field must not be DBNull, because the assignment to Decimal
-                    ' throws.
+                Case DataField_Data.FieldType.DataType_Integer, DataField_Data.FieldType.DataType_Decimal
+                    ' An integer or decimal field must not be DBNull, because the assignment to
+                    ' Decimal throws.
                     iValue = rows(0).Item(fieldInDBName)
                 Case DataField_Data.FieldType.DataType_Text
                     If Not IsDBNull(rows(0).Item(fieldInDBName)) Then
@@ -202,11 +202,10 @@ Module CompareConfigModule
             iV2 = 0.0
             cV2 = ""
             dV2 = Nothing
-            ' IsConflict starts True and turns False only on a difference. A fieldDataType outside
-            ' the three cases leaves every row True.
+            ' IsConflict starts True and turns False only on a difference.
             Dim IsConflict As Boolean = True
             Select Case fieldDataType
-                Case DataField_Data.FieldType.DataType_Integer
+                Case DataField_Data.FieldType.DataType_Integer, DataField_Data.FieldType.DataType_Decimal
                     iV2 = rows(i).Item(fieldInDBName)
                     If iV2 <> iValue Then
                         IsConflict = False
@@ -533,7 +532,7 @@ Module CompareConfigModule
                 ' copied as is.
                 For j As Integer = 0 To dtDataFromDB.Rows.Count - 1
                     If IsDBNull(dtDataFromImport.Rows(0).Item(dtDataFromImport.Columns(i).ColumnName)) Then
-                        dtDataFromDB.Rows(j).Item(dtDataFromImport.Columns(i).ColumnName) = Nothing
+                        dtDataFromDB.Rows(j).Item(dtDataFromImport.Columns(i).ColumnName) = DBNull.Value
                     Else
                         dtDataFromDB.Rows(j).Item(dtDataFromImport.Columns(i).ColumnName) = dtDataFromImport.Rows(0).Item(dtDataFromImport.Columns(i).ColumnName)
                     End If

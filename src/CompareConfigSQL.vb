@@ -380,8 +380,10 @@ Friend Class CompareConfigSQL
         End If
 
         Dim dtSQL As DataTable
-        stringSQL = "Select * From ProgramProperty " _
-                & "Where KeyTypeID = " & keyType & " Order By ProgramTypeID, PropertyID "
+        ' The alias pv lets tableKeyID narrow the delete below to the one property when both IDs
+        ' are given.
+        stringSQL = "Select * From ProgramProperty pv " _
+                & "Where KeyTypeID = " & keyType & tableKeyID & " Order By ProgramTypeID, PropertyID "
         dtSQL = dbUtil.List(stringSQL, objCnn, objTrans)
         Dim programID As Integer
         Dim I As Integer
@@ -414,9 +416,10 @@ Friend Class CompareConfigSQL
                 If isDelete = True Then
                     'Delete previous program type
                     deletedProperty = Mid(deletedProperty, 1, Len(deletedProperty) - 2)
-                    ' Removes the target keys' values for every property of this key type, one
-                    ' program type per statement. This lets the insert below re-create the
-                    ' rows rather than add beside existing ones.
+                    ' Removes the target keys' values for every property listed above (all of
+                    ' this key type, or the one chosen), one program type per statement. This
+                    ' lets the insert below re-create the rows rather than add beside existing
+                    ' ones.
                     stringSQL = "Delete From ProgramPropertyValue " _
                                 & "Where PropertyID IN (" & deletedProperty & ") " _
                                 & " AND ProgramTypeID = " & programID _

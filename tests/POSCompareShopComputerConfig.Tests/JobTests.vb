@@ -30,11 +30,11 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub SynchronizeOneShopProperty_CopiesItsValueTextAndDate()
+    Sub SynchronizeOneShopProperty_CopiesItsValueTextAndDateAndKeepsTheOthers()
         Using conn = Seed()
             Dim text As String = Nothing
             Assert.True(Config.SynchronizeConfig_ShopAdditionalData(DbUtil, conn, 1, "3", 1, 1, text))
-            Assert.StartsWith(Shop1Values, PropertyValues(conn, 1, 3))
+            Assert.Equal(Shop1Values & ";2/4", PropertyValues(conn, 1, 3))
         End Using
     End Sub
 
