@@ -240,7 +240,11 @@ Friend Class CompareConfigSQL
         If stringSQL <> "" Then
             stringSQL = "Update ComputerName Set " _
                     & Mid(stringSQL, 1, Len(stringSQL) - 2) _
-                    & " Where ComputerID IN (" & ToIDList(syncToGroupOfComputerID) & ") "
+                    & " Where ComputerID <> " & syncFromComputerID & " "
+            ' As in the property copy, an empty group updates every row but the source.
+            If syncToGroupOfComputerID <> "" Then
+                stringSQL = stringSQL & " AND ComputerID IN (" & ToIDList(syncToGroupOfComputerID) & ") "
+            End If
             dbUtil.sqlExecute(stringSQL, objCnn, objTrans)
         End If
 
@@ -332,7 +336,11 @@ Friend Class CompareConfigSQL
         If stringSQL <> "" Then
             stringSQL = "Update ProductLevel Set " _
                     & Mid(stringSQL, 1, Len(stringSQL) - 2) _
-                    & " Where ProductLevelID IN (" & ToIDList(syncToGroupOfShopID) & ") "
+                    & " Where ProductLevelID <> " & syncFromShopID & " "
+            ' As in the property copy, an empty group updates every row but the source.
+            If syncToGroupOfShopID <> "" Then
+                stringSQL = stringSQL & " AND ProductLevelID IN (" & ToIDList(syncToGroupOfShopID) & ") "
+            End If
             dbUtil.sqlExecute(stringSQL, objCnn, objTrans)
         End If
     End Function
@@ -419,11 +427,12 @@ Friend Class CompareConfigSQL
                     ' Removes the target keys' values for every property listed above (all of
                     ' this key type, or the one chosen), one program type per statement. This
                     ' lets the insert below re-create the rows rather than add beside existing
-                    ' ones.
+                    ' ones. The keys are those the insert writes to: valueAddition leaves out
+                    ' the source, and an empty group takes every other key.
                     stringSQL = "Delete From ProgramPropertyValue " _
                                 & "Where PropertyID IN (" & deletedProperty & ") " _
                                 & " AND ProgramTypeID = " & programID _
-                                & " AND KeyID IN (" & ToIDList(syncToGroupOfKeyID) & ") "
+                                & " AND KeyID IN (Select " & stringKeyID & " From " & stringTableKeyID & " s Where 1 = 1 " & valueAddition & ") "
                     dbUtil.sqlExecute(stringSQL, objCnn, objTrans)
                     deletedProperty = ""
                 End If

@@ -14,6 +14,12 @@ Public Class JobTests
             Assert.Equal("S3/Shop 3/1/10.0000", Scalar(conn, ShopSql, 3))
             Assert.Equal(Shop1Values, PropertyValues(conn, 1, 2))
             Assert.Equal(Shop1Values, PropertyValues(conn, 1, 3))
+
+            ' An empty target list means every shop but the source.
+            Insert(conn, "ProductLevel", "ProductLevelID", 4)
+            Assert.True(Config.SynchronizeConfig_ShopData(DbUtil, conn, 1, "", text))
+            Assert.Equal("1/10.0000", Scalar(conn, ShopSql, 4))
+            Assert.Equal(Shop1Values, PropertyValues(conn, 1, 4))
         End Using
     End Sub
 
@@ -26,6 +32,10 @@ Public Class JobTests
             Assert.Equal("PC 3/P1", Scalar(conn, ComputerSql, 3))
             Assert.Equal(Shop1Values, PropertyValues(conn, 2, 2))
             Assert.Equal(Shop1Values, PropertyValues(conn, 2, 3))
+
+            Insert(conn, "ComputerName", "ComputerID", 4)
+            Assert.True(Config.SynchronizeConfig_ComputerData(DbUtil, conn, 1, "", text))
+            Assert.Equal("P1", Scalar(conn, ComputerSql, 4))
         End Using
     End Sub
 
@@ -35,6 +45,11 @@ Public Class JobTests
             Dim text As String = Nothing
             Assert.True(Config.SynchronizeConfig_ShopAdditionalData(DbUtil, conn, 1, "3", 1, 1, text))
             Assert.Equal(Shop1Values & ";2/4", PropertyValues(conn, 1, 3))
+
+            ' A target list that holds the source leaves the source's value in place.
+            Assert.True(Config.SynchronizeConfig_ShopAdditionalData(DbUtil, conn, 1, "1,2", 1, 1, text))
+            Assert.Equal(Shop1Values, PropertyValues(conn, 1, 1))
+            Assert.Equal(Shop1Values, PropertyValues(conn, 1, 2))
         End Using
     End Sub
 
@@ -44,6 +59,9 @@ Public Class JobTests
             Dim text As String = Nothing
             Assert.True(Config.SynchronizeConfig_ComputerAdditionalData(DbUtil, conn, 1, "3", 2, 1, text))
             Assert.StartsWith(Shop1Values, PropertyValues(conn, 2, 3))
+
+            Assert.True(Config.SynchronizeConfig_ComputerAdditionalData(DbUtil, conn, 1, "", 2, 1, text))
+            Assert.Equal(Shop1Values, PropertyValues(conn, 2, 2))
         End Using
     End Sub
 
