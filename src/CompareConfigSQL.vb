@@ -91,7 +91,7 @@ Friend Class CompareConfigSQL
         dsData.Tables.Add(dtSQL)
 
         ' Key type 2 exports the shop-level properties and only this shop's values.
-        dsData = ExportProgramPropertySet(dbUtil, objCnn, dsData, 2, productLevelID)
+        dsData = ExportProgramPropertySet(dbUtil, objCnn, dsData, CompareConfigBy.CompareByShop, productLevelID)
         Return dsData
     End Function
     Public Shared Function ExportComputerDataToDataSet(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, _
@@ -106,7 +106,7 @@ Friend Class CompareConfigSQL
         dsData.Tables.Add(dtSQL)
 
         'Export properties and values
-        dsData = ExportProgramPropertySet(dbUtil, objCnn, dsData, 3, computerID)
+        dsData = ExportProgramPropertySet(dbUtil, objCnn, dsData, CompareConfigBy.CompareByComputer, computerID)
 
         Return dsData
     End Function
@@ -127,9 +127,9 @@ Friend Class CompareConfigSQL
         Select Case keyType
             Case 1
                 dtSQL.TableName = "ProgramPropertyPropertyLevel"
-            Case 2
+            Case CompareConfigBy.CompareByShop
                 dtSQL.TableName = "ProgramPropertyShopLevel"
-            Case 3
+            Case CompareConfigBy.CompareByComputer
                 dtSQL.TableName = "ProgramPropertyComputerLevel"
         End Select
         dsProperty.Tables.Add(dtSQL)
@@ -141,9 +141,9 @@ Friend Class CompareConfigSQL
                 ' Property level has no key filter, so every value of those properties is
                 ' exported.
                 valueCondition = ""
-            Case 2
+            Case CompareConfigBy.CompareByShop
                 valueCondition = " AND ppv.KeyID = " & shopID
-            Case 3
+            Case CompareConfigBy.CompareByComputer
                 valueCondition = " AND ppv.KeyID = " & shopID
             Case Else
                 valueCondition = ""
@@ -157,9 +157,9 @@ Friend Class CompareConfigSQL
         Select Case keyType
             Case 1
                 dtSQL.TableName = "ProgramPropertyValuePropertyLevel"
-            Case 2
+            Case CompareConfigBy.CompareByShop
                 dtSQL.TableName = "ProgramPropertyValueShopLevel"
-            Case 3
+            Case CompareConfigBy.CompareByComputer
                 dtSQL.TableName = "ProgramPropertyValueComputerLevel"
         End Select
         dsProperty.Tables.Add(dtSQL)
@@ -356,14 +356,14 @@ Friend Class CompareConfigSQL
         ' Only shop level (2, ProductLevel) and computer level (3, ComputerName) can be
         ' synchronised. Any other key type returns 0 without touching the database.
         Select Case keyType
-            Case 2
+            Case CompareConfigBy.CompareByShop
                 stringKeyID = "s.ProductLevelID"
                 stringTableKeyID = "ProductLevel"
                 valueAddition = " AND s.ProductLevelID <> " & syncFromKeyID & " "
                 If syncToGroupOfKeyID <> "" Then
                     valueAddition = valueAddition & " AND s.ProductLevelID IN (" & ToIDList(syncToGroupOfKeyID) & ") "
                 End If
-            Case 3
+            Case CompareConfigBy.CompareByComputer
                 stringKeyID = "s.ComputerID"
                 stringTableKeyID = "ComputerName"
                 valueAddition = " AND s.ComputerID <> " & syncFromKeyID & " "

@@ -21,7 +21,7 @@ Public Class POSCompareShopComputerConfig
         dtAdditionalData = New DataTable
         dtPropertyData = New DataTable
         ' The two tables are created empty here and filled by the call.
-        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, 3, "", dtAdditionalData, dtPropertyData)
+        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByComputer, "", dtAdditionalData, dtPropertyData)
         Dim columnTitle As String
         Dim columnType As DataField_Data.FieldType
         Dim idx As Integer
@@ -134,7 +134,7 @@ Public Class POSCompareShopComputerConfig
         dtProductLevelData = CompareConfigSQL.ListAllProductLevelData(dbUtil, conn, "")
         dtAdditionalData = New DataTable
         dtPropertyData = New DataTable
-        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, 2, "", dtAdditionalData, dtPropertyData)
+        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByShop, "", dtAdditionalData, dtPropertyData)
         Dim columnTitle As String
         Dim columnDescription As String
         Dim columnType As DataField_Data.FieldType
@@ -297,7 +297,7 @@ Public Class POSCompareShopComputerConfig
             CompareConfigSQL.SynchonizeComputerDataValue(dbUtil, conn, mtTran, syncFromComputerID, syncToComputerID)
 
             '--- Update All Property Value
-            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, 3, -1, -1, syncFromComputerID, syncToComputerID)
+            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, CompareConfigBy.CompareByComputer, -1, -1, syncFromComputerID, syncToComputerID)
 
             mtTran.Commit()
 
@@ -326,7 +326,7 @@ Public Class POSCompareShopComputerConfig
             CompareConfigSQL.SynchonizeShopDataValue(dbUtil, conn, mtTran, syncFromShopID, syncToShopID)
 
             '--- Update All Property Value
-            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, 2, -1, -1, syncFromShopID, syncToShopID)
+            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, CompareConfigBy.CompareByShop, -1, -1, syncFromShopID, syncToShopID)
 
             mtTran.Commit()
 
@@ -346,7 +346,7 @@ Public Class POSCompareShopComputerConfig
         Dim mtTran As MySqlTransaction
         mtTran = conn.BeginTransaction(IsolationLevel.Serializable)
         Try
-            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, 2, programTypeID, propertyID, syncFromShopID, syncToShopID)
+            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, CompareConfigBy.CompareByShop, programTypeID, propertyID, syncFromShopID, syncToShopID)
             mtTran.Commit()
         Catch ex As Exception
             resultText = ex.ToString
@@ -364,7 +364,7 @@ Public Class POSCompareShopComputerConfig
         Dim mtTran As MySqlTransaction
         mtTran = conn.BeginTransaction(IsolationLevel.Serializable)
         Try
-            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, 3, programTypeID, propertyID, syncFromComputerID, syncToComputerID)
+            CompareConfigSQL.SynchonizeProgramPropertyDataValue(dbUtil, conn, mtTran, CompareConfigBy.CompareByComputer, programTypeID, propertyID, syncFromComputerID, syncToComputerID)
             mtTran.Commit()
         Catch ex As Exception
             resultText = ex.ToString
