@@ -371,9 +371,6 @@ Friend Class CompareConfigSQL
                     valueAddition = valueAddition & " AND s.ComputerID IN (" & ToIDList(syncToGroupOfKeyID) & ") "
                 End If
             Case Else
-                stringKeyID = ""
-                stringTableKeyID = ""
-                valueAddition = ""
                 Return 0
         End Select
 

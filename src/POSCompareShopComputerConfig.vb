@@ -136,7 +136,6 @@ Public Class POSCompareShopComputerConfig
         dtPropertyData = New DataTable
         CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByShop, "", dtAdditionalData, dtPropertyData)
         Dim columnTitle As String
-        Dim columnDescription As String
         Dim columnType As DataField_Data.FieldType
         Dim idx As Integer
         For idx = 0 To dtProductLevelData.Columns.Count - 1
@@ -145,7 +144,6 @@ Public Class POSCompareShopComputerConfig
             columnTitle = dtProductLevelData.Columns(idx).ColumnName
             columnType = DataField_Data.FieldType.DataType_Integer
             addData = True
-            columnDescription = dtProductLevelData.Columns(idx).ColumnName
 
             Select Case UCase(dtProductLevelData.Columns(idx).ColumnName)
                 ' The only column in this method compared as a decimal. It keeps its raw column
@@ -271,9 +269,6 @@ Public Class POSCompareShopComputerConfig
             End Select
 
             If addData = True Then
-                If idx = 15 Then
-                    columnDescription = ""
-                End If
                 result.CompareShopDataFiledList.Add(CompareConfigModule.CompareDataFieldProcess(columnTitle, dtProductLevelData.Columns(idx).ColumnName, "ProductLevelID", "ProductLevelCode", "ProductLevelName", columnType, keyShopID, dtProductLevelData))
             End If
         Next
