@@ -114,18 +114,18 @@ Module CompareConfigModule
                         dV2 = Nothing
                     End If
                 End If
-                ' IsConflict is True only when the integer, trimmed text and date all equal the
+                ' IsSameValue is True only when the integer, trimmed text and date all equal the
                 ' main key's values. Any difference sets it to False. Trimming makes "A " equal
                 ' "A".
-                Dim IsConflict As Boolean
+                Dim IsSameValue As Boolean
                 If iValue <> iV2 _
                         Or Trim(cValue) <> Trim(cV2) _
                         Or dValue <> dV2 Then
-                    IsConflict = False
+                    IsSameValue = False
                 Else
-                    IsConflict = True
+                    IsSameValue = True
                 End If
-                cp.ComparePropertyList.Add(CompareToPropertyValue_Data.NewComparePropertyValue(CInt(dtProperty.Rows(i).Item("ProgramTypeID")), CInt(dtProperty.Rows(i).Item("PropertyID")), dtProperty.Rows(i).Item("PropertyName"), rows(j).Item(compareFieldKeyID), strKC, rows(j).Item(compareFieldKeyName), iV2, cV2, dV2, IsConflict))
+                cp.ComparePropertyList.Add(CompareToPropertyValue_Data.NewComparePropertyValue(CInt(dtProperty.Rows(i).Item("ProgramTypeID")), CInt(dtProperty.Rows(i).Item("PropertyID")), dtProperty.Rows(i).Item("PropertyName"), rows(j).Item(compareFieldKeyID), strKC, rows(j).Item(compareFieldKeyName), iV2, cV2, dV2, IsSameValue))
             Next
         Next
 
@@ -202,13 +202,13 @@ Module CompareConfigModule
             iV2 = 0.0
             cV2 = ""
             dV2 = Nothing
-            ' IsConflict starts True and turns False only on a difference.
-            Dim IsConflict As Boolean = True
+            ' IsSameValue starts True and turns False only on a difference.
+            Dim IsSameValue As Boolean = True
             Select Case fieldDataType
                 Case DataField_Data.FieldType.DataType_Integer, DataField_Data.FieldType.DataType_Decimal
                     iV2 = rows(i).Item(fieldInDBName)
                     If iV2 <> iValue Then
-                        IsConflict = False
+                        IsSameValue = False
                     End If
                 Case DataField_Data.FieldType.DataType_Text
                     If Not IsDBNull(rows(i).Item(fieldInDBName)) Then
@@ -217,17 +217,17 @@ Module CompareConfigModule
                     ' Text is compared as stored, without trimming, unlike the property
                     ' comparison.
                     If cV2 <> sValue Then
-                        IsConflict = False
+                        IsSameValue = False
                     End If
                 Case DataField_Data.FieldType.DataType_Date
                     If Not IsDBNull(rows(i).Item(fieldInDBName)) Then
                         dV2 = rows(i).Item(fieldInDBName)
                     End If
                     If dV2 <> dValue Then
-                        IsConflict = False
+                        IsSameValue = False
                     End If
             End Select
-            returnData.CompareFieldList.Add(CompareToDataFiled_Data.NewCompareFieldValue(displayFieldName, fieldInDBName, rows(i).Item(compareFieldKeyID), strKC, rows(i).Item(compareFieldKeyName), iV2, cV2, dV2, fieldDataType, IsConflict))
+            returnData.CompareFieldList.Add(CompareToDataFiled_Data.NewCompareFieldValue(displayFieldName, fieldInDBName, rows(i).Item(compareFieldKeyID), strKC, rows(i).Item(compareFieldKeyName), iV2, cV2, dV2, fieldDataType, IsSameValue))
         Next
 
         Return returnData
