@@ -111,12 +111,11 @@ Friend Class CompareConfigSQL
         Return dsData
     End Function
     ''' <summary>
-    ''' The shopID parameter is the key of whichever level keyType selects, a computer ID for
-    ''' key type 3. Two tables are added: the property definitions and the values, named per
-    ''' level.
+    ''' keyID is the shop or computer ID of the level that keyType selects. Two tables are added:
+    ''' the property definitions and the values, named per level.
     ''' </summary>
     Private Shared Function ExportProgramPropertySet(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, _
-                ByVal dsProperty As DataSet, ByVal keyType As Integer, ByVal shopID As Integer) As DataSet
+                ByVal dsProperty As DataSet, ByVal keyType As Integer, ByVal keyID As Integer) As DataSet
         '------Property list
         Dim stringSQL As String
         Dim dtSQL As DataTable
@@ -142,9 +141,9 @@ Friend Class CompareConfigSQL
                 ' exported.
                 valueCondition = ""
             Case CompareConfigBy.CompareByShop
-                valueCondition = " AND ppv.KeyID = " & shopID
+                valueCondition = " AND ppv.KeyID = " & keyID
             Case CompareConfigBy.CompareByComputer
-                valueCondition = " AND ppv.KeyID = " & shopID
+                valueCondition = " AND ppv.KeyID = " & keyID
             Case Else
                 valueCondition = ""
         End Select
@@ -350,22 +349,22 @@ Friend Class CompareConfigSQL
             ByVal keyType As Integer, ByVal programTypeID As Integer, ByVal propertyID As Integer, _
             ByVal syncFromKeyID As Integer, ByVal syncToGroupOfKeyID As String) As Integer
         Dim stringKeyID As String
-        Dim stringTableKeyID As String
-        Dim tableKeyID As String
+        Dim stringKeyTable As String
+        Dim propertyCondition As String
         Dim valueAddition As String
         ' Only shop level (2, ProductLevel) and computer level (3, ComputerName) can be
         ' synchronised. Any other key type returns 0 without touching the database.
         Select Case keyType
             Case CompareConfigBy.CompareByShop
                 stringKeyID = "s.ProductLevelID"
-                stringTableKeyID = "ProductLevel"
+                stringKeyTable = "ProductLevel"
                 valueAddition = " AND s.ProductLevelID <> " & syncFromKeyID & " "
                 If syncToGroupOfKeyID <> "" Then
                     valueAddition = valueAddition & " AND s.ProductLevelID IN (" & ToIDList(syncToGroupOfKeyID) & ") "
                 End If
             Case CompareConfigBy.CompareByComputer
                 stringKeyID = "s.ComputerID"
-                stringTableKeyID = "ComputerName"
+                stringKeyTable = "ComputerName"
                 valueAddition = " AND s.ComputerID <> " & syncFromKeyID & " "
                 If syncToGroupOfKeyID <> "" Then
                     valueAddition = valueAddition & " AND s.ComputerID IN (" & ToIDList(syncToGroupOfKeyID) & ") "
@@ -378,17 +377,17 @@ Friend Class CompareConfigSQL
         ' The copy is narrowed to a single property only when both IDs are given; -1 in either
         ' one means all properties of the key type.
         If programTypeID <> -1 And propertyID <> -1 Then
-            tableKeyID = " AND pv.ProgramTypeID = " & programTypeID _
+            propertyCondition = " AND pv.ProgramTypeID = " & programTypeID _
                     & " AND pv.PropertyID = " & propertyID
         Else
-            tableKeyID = " "
+            propertyCondition = " "
         End If
 
         Dim dtSQL As DataTable
-        ' The alias pv lets tableKeyID narrow the delete below to the one property when both IDs
-        ' are given.
+        ' The alias pv lets propertyCondition narrow the delete below to the one property when
+        ' both IDs are given.
         stringSQL = "Select * From ProgramProperty pv " _
-                & "Where KeyTypeID = " & keyType & tableKeyID & " Order By ProgramTypeID, PropertyID "
+                & "Where KeyTypeID = " & keyType & propertyCondition & " Order By ProgramTypeID, PropertyID "
         dtSQL = dbUtil.List(stringSQL, objCnn, objTrans)
         Dim programID As Integer
         Dim I As Integer
@@ -429,7 +428,7 @@ Friend Class CompareConfigSQL
                     stringSQL = "Delete From ProgramPropertyValue " _
                                 & "Where PropertyID IN (" & deletedProperty & ") " _
                                 & " AND ProgramTypeID = " & programID _
-                                & " AND KeyID IN (Select " & stringKeyID & " From " & stringTableKeyID & " s Where 1 = 1 " & valueAddition & ") "
+                                & " AND KeyID IN (Select " & stringKeyID & " From " & stringKeyTable & " s Where 1 = 1 " & valueAddition & ") "
                     dbUtil.sqlExecute(stringSQL, objCnn, objTrans)
                     deletedProperty = ""
                 End If
@@ -448,9 +447,9 @@ Friend Class CompareConfigSQL
         stringSQL = "Insert INTO ProgramPropertyValue" _
                 & "(ProgramTypeID, PropertyID, KeyID, PropertyValue, PropertyTextValue, PropertyDateValue) " _
                 & "Select pv.ProgramTypeID, pv.PropertyID, " & stringKeyID & ", pv.PropertyValue, pv.PropertyTextValue, pv.PropertyDateValue " _
-                & "From ProgramProperty pp, ProgramPropertyValue pv, " & stringTableKeyID & " s " _
+                & "From ProgramProperty pp, ProgramPropertyValue pv, " & stringKeyTable & " s " _
                 & "Where pp.PropertyID = pv.PropertyID AND pp.ProgramTypeID = pv.ProgramTypeID " _
-                & "AND   pv.KeyID = " & syncFromKeyID & " AND pp.KeyTypeID = " & keyType & tableKeyID _
+                & "AND   pv.KeyID = " & syncFromKeyID & " AND pp.KeyTypeID = " & keyType & propertyCondition _
                 & valueAddition
         dbUtil.sqlExecute(stringSQL, objCnn, objTrans)
 
