@@ -15,13 +15,13 @@ Public Class POSCompareShopComputerConfig
         Dim addData As Boolean
         Dim result As New CompareComputerConfig_Data
         Dim dtComputerData As DataTable
-        Dim dtAdditionalData As DataTable
-        Dim dtPropertyData As DataTable
+        Dim dtProperty As DataTable
+        Dim dtPropertyValue As DataTable
         dtComputerData = CompareConfigSQL.ListAllComputerData(dbUtil, conn, "")
-        dtAdditionalData = New DataTable
-        dtPropertyData = New DataTable
-        ' The two tables are created empty here and filled by the call.
-        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByComputer, "", dtAdditionalData, dtPropertyData)
+        dtProperty = New DataTable
+        dtPropertyValue = New DataTable
+        ' The two tables are created empty here and replaced by the ones the call reads.
+        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByComputer, "", dtProperty, dtPropertyValue)
         Dim columnTitle As String
         Dim columnType As DataField_Data.FieldType
         Dim idx As Integer
@@ -116,7 +116,7 @@ Public Class POSCompareShopComputerConfig
         Next
         ' Uses the same computer table, so additional properties cover the same set of computers
         ' as the field list.
-        result.CompareComputerAdditionalPropertyList = CompareConfigModule.CompareAdditionalPropertyProcess("ComputerID", "", "ComputerName", keyComputerID, dtComputerData, dtAdditionalData, dtPropertyData)
+        result.CompareComputerAdditionalPropertyList = CompareConfigModule.CompareAdditionalPropertyProcess("ComputerID", "", "ComputerName", keyComputerID, dtComputerData, dtProperty, dtPropertyValue)
         Return result
     End Function
 
@@ -129,12 +129,12 @@ Public Class POSCompareShopComputerConfig
         Dim addData As Boolean
         Dim result As New CompareShopConfig_Data
         Dim dtProductLevelData As DataTable
-        Dim dtAdditionalData As DataTable
-        Dim dtPropertyData As DataTable
+        Dim dtProperty As DataTable
+        Dim dtPropertyValue As DataTable
         dtProductLevelData = CompareConfigSQL.ListAllProductLevelData(dbUtil, conn, "")
-        dtAdditionalData = New DataTable
-        dtPropertyData = New DataTable
-        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByShop, "", dtAdditionalData, dtPropertyData)
+        dtProperty = New DataTable
+        dtPropertyValue = New DataTable
+        CompareConfigSQL.ListAllProgramPropertyData(dbUtil, conn, CompareConfigBy.CompareByShop, "", dtProperty, dtPropertyValue)
         Dim columnTitle As String
         Dim columnType As DataField_Data.FieldType
         Dim idx As Integer
@@ -273,7 +273,7 @@ Public Class POSCompareShopComputerConfig
             End If
         Next
         ' Additional properties are compared across the same product level rows as the field list.
-        result.CompareShopAdditionalPropertyList = CompareConfigModule.CompareAdditionalPropertyProcess("ProductLevelID", "ProductLevelCode", "ProductLevelName", keyShopID, dtProductLevelData, dtAdditionalData, dtPropertyData)
+        result.CompareShopAdditionalPropertyList = CompareConfigModule.CompareAdditionalPropertyProcess("ProductLevelID", "ProductLevelCode", "ProductLevelName", keyShopID, dtProductLevelData, dtProperty, dtPropertyValue)
         Return result
     End Function
 
