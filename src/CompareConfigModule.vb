@@ -373,17 +373,17 @@ Module CompareConfigModule
             End If
         Next
 
-        Dim dsGP() As DataTable = {}
+        Dim dtTargetPropertyValues() As DataTable = {}
         dtDataFromImport = dsComputerData.Tables("ProgramPropertyValueComputerLevel")
         For i As Integer = 0 To SplitImportToComputerID.Length - 1
             ' The array grows by one slot per target ID.
-            ReDim Preserve dsGP(dsGP.Length)
+            ReDim Preserve dtTargetPropertyValues(dtTargetPropertyValues.Length)
             ' Each target gets its own copy, so rewriting KeyID does not change the package table
             ' or the other targets. For example, IDs "3,7" and 5 property rows give 2 tables of 5
             ' rows, with KeyID 3 and 7.
-            dsGP(dsGP.Length - 1) = dtDataFromImport.Copy
-            For j As Integer = 0 To dsGP(dsGP.Length - 1).Rows.Count - 1
-                dsGP(dsGP.Length - 1).Rows(j).Item("KeyID") = SplitImportToComputerID(i)
+            dtTargetPropertyValues(dtTargetPropertyValues.Length - 1) = dtDataFromImport.Copy
+            For j As Integer = 0 To dtTargetPropertyValues(dtTargetPropertyValues.Length - 1).Rows.Count - 1
+                dtTargetPropertyValues(dtTargetPropertyValues.Length - 1).Rows(j).Item("KeyID") = SplitImportToComputerID(i)
             Next
         Next
 
@@ -396,8 +396,8 @@ Module CompareConfigModule
             resultText = "Update Computer Data"
             importManageData.AddNewOrUpdateDataToDatabase(conn, trans, dtDataFromDB, "ComputerName", "ComputerID")
             resultText = "Update Additional Computer Data"
-            For i As Integer = 0 To dsGP.Length - 1
-                importManageData.DeleteExistDataAndAddBlockOfDataIntoDatabaseFor3KeyDatabase(conn, trans, dsGP(i), "ProgramTypeID", "PropertyID", "KeyID", "ProgramPropertyValue")
+            For i As Integer = 0 To dtTargetPropertyValues.Length - 1
+                importManageData.DeleteExistDataAndAddBlockOfDataIntoDatabaseFor3KeyDatabase(conn, trans, dtTargetPropertyValues(i), "ProgramTypeID", "PropertyID", "KeyID", "ProgramPropertyValue")
             Next
 
             trans.Commit()
@@ -540,14 +540,14 @@ Module CompareConfigModule
             End If
         Next
 
-        Dim dsGP() As DataTable = {}
+        Dim dtTargetPropertyValues() As DataTable = {}
         dtDataFromImport = dsShopData.Tables("ProgramPropertyValueShopLevel")
         For i As Integer = 0 To SplitImportToShopID.Length - 1
             ' The array gets one copy of the value table per target shop.
-            ReDim Preserve dsGP(dsGP.Length)
-            dsGP(dsGP.Length - 1) = dtDataFromImport.Copy
-            For j As Integer = 0 To dsGP(dsGP.Length - 1).Rows.Count - 1
-                dsGP(dsGP.Length - 1).Rows(j).Item("KeyID") = SplitImportToShopID(i)
+            ReDim Preserve dtTargetPropertyValues(dtTargetPropertyValues.Length)
+            dtTargetPropertyValues(dtTargetPropertyValues.Length - 1) = dtDataFromImport.Copy
+            For j As Integer = 0 To dtTargetPropertyValues(dtTargetPropertyValues.Length - 1).Rows.Count - 1
+                dtTargetPropertyValues(dtTargetPropertyValues.Length - 1).Rows(j).Item("KeyID") = SplitImportToShopID(i)
             Next
         Next
 
@@ -557,8 +557,8 @@ Module CompareConfigModule
             resultText = "Update Shop Data"
             importManageData.AddNewOrUpdateDataToDatabase(conn, trans, dtDataFromDB, "ProductLevel", "ProductLevelID")
             resultText = "Update Additional Shop Data"
-            For i As Integer = 0 To dsGP.Length - 1
-                importManageData.DeleteExistDataAndAddBlockOfDataIntoDatabaseFor3KeyDatabase(conn, trans, dsGP(i), "ProgramTypeID", "PropertyID", "KeyID", "ProgramPropertyValue")
+            For i As Integer = 0 To dtTargetPropertyValues.Length - 1
+                importManageData.DeleteExistDataAndAddBlockOfDataIntoDatabaseFor3KeyDatabase(conn, trans, dtTargetPropertyValues(i), "ProgramTypeID", "PropertyID", "KeyID", "ProgramPropertyValue")
             Next
 
             trans.Commit()
