@@ -33,4 +33,14 @@ Public Class CompareTests
             Assert.Equal({True, False}, field.CompareFieldList.Select(Function(f) f.IsSameValue))
         End Using
     End Sub
+
+    <Fact>
+    Sub CompareShops_ComparesServiceChargeAsDecimal()
+        Using conn = Seed()
+            Dim field = Config.CompareConfig_ShopData(DbUtil, conn, 1).CompareShopDataFiledList.Single(Function(f) f.MainFieldData.FieldInDBName = "ServiceCharge")
+            Assert.Equal(10D, field.MainFieldData.Value)
+            Assert.Equal(5D, field.CompareFieldList(0).DataField.Value)
+            Assert.False(field.CompareFieldList(0).IsSameValue)
+        End Using
+    End Sub
 End Class

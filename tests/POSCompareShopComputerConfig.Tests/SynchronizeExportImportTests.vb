@@ -1,6 +1,6 @@
 Imports Config = POSCompareShopComputerConfig.POSCompareShopComputerConfig
 
-Public Class JobTests
+Public Class SynchronizeExportImportTests
     Const ShopSql = "SELECT CONCAT_WS('/', ProductLevelCode, ProductLevelName, PrintVATInReceipt, ServiceCharge) FROM ProductLevel WHERE ProductLevelID = @p0"
     Const ComputerSql = "SELECT CONCAT_WS('/', ComputerName, PrinterName) FROM ComputerName WHERE ComputerID = @p0"
     Const Shop1Values = "1/7/A/2026-01-02 00:00:00"
